@@ -19,10 +19,10 @@ Public Class Form1
         ret = poly.PolyConnect(TextBoxIniFile.Text)
         If ret = Polymsg.MSG_NO_ERROR Then
 
-            If poly.GetInforData(Model, WaveRange, PortNo) = Polymsg.MSG_NO_ERROR Then
+            If poly.GetInforData(Model, "", WaveRange) = Polymsg.MSG_NO_ERROR Then
                 LabelModel.Text = Model
                 LabelWaveRange.Text = WaveRange
-                LabelPortNo.Text = PortNo
+                LabelPortNo.Text = poly.GetComPortNumber
                 Timer1.Start()
             End If
 

@@ -96,7 +96,7 @@ namespace RalleRia
         private bool polyDllStatus;
         public double StartPoint_nm;
         public double EndPoint_nm;
-        private readonly WATCrypt m_crypt = new WATCrypt("CRYPT_KEY_PLACEHOLDER");
+        private readonly WATCrypt m_crypt = new WATCrypt("RaRiTbl1");
 
         private int[] polyDeviceAxisSetting = new int[6];
         private int[] polyDeviceStatus = new int[6];

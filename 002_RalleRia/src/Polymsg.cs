@@ -34,5 +34,6 @@ namespace RalleRia
         ERR_NOT_FOUND_WAVE = -21,       // 사용할 수 없는 파장으로 설정 시
         ERR_SET_WAVE_ERROR = -22,       // 파장을 설정하는 도중에 에러 발생시.
         ERR_SET_DIMMING_VAL_ERROR = -23,       // DimmingControl을 하는 도중에 에러 발생시.
+        ERR_MODULE_NOT_ENABLED = -24,  // FindWave: a table row that cannot be read
     }
 }
