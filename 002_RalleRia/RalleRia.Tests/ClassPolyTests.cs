@@ -173,6 +173,10 @@ namespace RalleRia.Tests
             string sw = "", cw = "", lw = "", fwhm = "";
             poly.GetCurrentWavelength(ref sw, ref cw, ref lw, ref fwhm);
             Assert.Equal("550.0", cw);
+            // 561.7 + 0.1 is 561.8000000000001 in binary floating point.
+            Assert.Equal(0, poly.SetMovingWavelengthCont(0.1));
+            Assert.Equal(0, poly.SetWavelength("561.7", "3"));
+            Assert.True(device.Received("$,GOA,1123,1133,1143,3,6,3"));
         }
 
         [Fact]

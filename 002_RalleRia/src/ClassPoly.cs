@@ -429,8 +429,15 @@ namespace RalleRia
             if (CW == "" || FWHM == "") return -10;
 
             poly2.msgRaman = false;
-            poly2.targetCWL = Convert.ToDouble(CW, CultureInfo.InvariantCulture);
-            poly2.targetFWHM = Convert.ToDouble(FWHM, CultureInfo.InvariantCulture);
+            try
+            {
+                poly2.targetCWL = Convert.ToDouble(CW, CultureInfo.InvariantCulture);
+                poly2.targetFWHM = Convert.ToDouble(FWHM, CultureInfo.InvariantCulture);
+            }
+            catch
+            {
+                return -10;
+            }
 
             int result = SetWave(poly2.targetCWL, poly2.targetFWHM);
             if (result == 0)
@@ -500,7 +507,7 @@ namespace RalleRia
 
             poly2.busy = true;
             // Only TML, RPW and BPW serials have blank positions. For any other prefix iResult
-            // stays 0, no move is sent and busy stays true.
+            // stays 0, no move is sent and busy is cleared again.
             switch (poly2.SerialNumber.Substring(0, 3))
             {
                 case "TML":
@@ -511,6 +518,9 @@ namespace RalleRia
                     break;
                 case "BPW":
                     iResult = GoPosAll(2048, 0, 1024, 9, 9, 4);
+                    break;
+                default:
+                    poly2.busy = false;
                     break;
             }
             return iResult;
@@ -549,6 +559,7 @@ namespace RalleRia
                 if (result == (int)Polymsg.MSG_NO_ERROR)
                 {
                     bScanWaveEnable = true;
+                    ScanRunning = true;
                     ScanWaveThread = new Thread(TaskScanWave);
                     ScanWaveThread.Start();
                     return (int)Polymsg.MSG_NO_ERROR;
@@ -585,6 +596,7 @@ namespace RalleRia
                 if (result == (int)Polymsg.MSG_NO_ERROR)
                 {
                     bScanWaveEnable = true;
+                    ScanRunning = true;
                     ScanWaveThread = new Thread(TaskScanWave);
                     ScanWaveThread.Start();
                     return (int)Polymsg.MSG_NO_ERROR;
@@ -666,6 +678,7 @@ namespace RalleRia
                     waveCnt = (int)((ScanStart - ScanEnd) / ScanStep);
                 }
                 bScanWaveEnable = true;
+                ScanRunning = true;
                 ScanWaveThread = new Thread(TaskScanRaman);
                 ScanWaveThread.Start();
                 return (int)Polymsg.MSG_NO_ERROR;
@@ -1003,13 +1016,15 @@ namespace RalleRia
         {
             int result = 0;
 
+            // The count is rounded to 6 places before it truncates, so that float error such as
+            // 0.3 / 0.1 = 2.999… does not drop the end point.
             if (ScanEnd > ScanStart)
             {
-                waveCnt = (int)((ScanEnd - ScanStart) / ScanStep);
+                waveCnt = (int)Math.Round((ScanEnd - ScanStart) / ScanStep, 6);
             }
             else
             {
-                waveCnt = (int)((ScanStart - ScanEnd) / ScanStep);
+                waveCnt = (int)Math.Round((ScanStart - ScanEnd) / ScanStep, 6);
             }
             // The list holds waveCnt + 1 points including both ends, and only exact 0.1 nm rounded
             // values. These must match the table keys exactly, for example 550.0, 550.5, 551.0.
@@ -1025,9 +1040,10 @@ namespace RalleRia
                 {
                     cwl = Math.Round((ScanStart - result * ScanStep), 1);
                 }
-                // The lookup is done only to validate the point here. Its target positions are
-                // overwritten by the next lookup and fetched again when the scan sets each point.
-                int _result = FindWave(cwl, ScanFwhm);
+                // The lookup is done only to validate the point here, with the offset that SetWave
+                // adds. Its target positions are overwritten by the next lookup and fetched again
+                // when the scan sets each point.
+                int _result = FindWave(Math.Round(cwl + poly2.movingWave, 1), ScanFwhm);
                 poly2.commandWavelength = cwl;
                 poly2.commandFWHM = ScanFwhm;
                 if (_result == 0)
@@ -1167,15 +1183,16 @@ namespace RalleRia
         // 파장 테이블을 검색하고 모터를 구동하여 파장을 설정한다.
         private int SetWave(double cwl, double fwhm)
         {
-            // The lookup uses the offset wavelength, but commandWavelength and CurrentCWL keep the
-            // requested one, so messages show what the caller asked for.
-            int iResult = FindWave(cwl+poly2.movingWave, fwhm);
+            // The lookup uses the offset wavelength, rounded to the table's 0.1 nm, but
+            // commandWavelength and CurrentCWL keep the requested one, so messages show what the
+            // caller asked for.
+            int iResult = FindWave(Math.Round(cwl+poly2.movingWave, 1), fwhm);
             poly2.commandWavelength = cwl;
             poly2.commandFWHM = fwhm;
             if (iResult == 0)
             {
-                // The current values are recorded before the move is sent, so a failed move still
-                // leaves bSetWaveOK set and the current values changed.
+                // The current values are recorded before the move is sent, and a failed move
+                // clears bSetWaveOK, so they are not reported.
                 poly2.bSetWaveOK = true;
                 poly2.CurrentCWL = cwl;
                 poly2.CurrentSW = poly2.targetSW;
@@ -1190,6 +1207,7 @@ namespace RalleRia
                 // 모터 이동 명령
                 iResult = GoPosAll(poly2.targetPosF1, poly2.targetPosF2,
                     poly2.targetPosF3, poly2.targetPosFW1, poly2.targetPosFW2, poly2.targetPosFW4);
+                poly2.bSetWaveOK = iResult == 0;
             }
             return iResult;
         }
@@ -1225,9 +1243,9 @@ namespace RalleRia
                 sPort.StopBits = StopBits.One;
                 sPort.ReadTimeout = 500;
                 sPort.WriteTimeout = 500;
-                // The handler is attached again on every open, including each port tried in a
-                // scan. Repeated opens add duplicate subscriptions, and each one parses the same
-                // incoming bytes.
+                // The handler is detached first, so that opening again, as each port tried in a
+                // scan does, leaves one subscription.
+                sPort.DataReceived -= sPort_DataReceived;
                 sPort.DataReceived += sPort_DataReceived;
                 sPort.Open();
                 if (!sPort.IsOpen)
