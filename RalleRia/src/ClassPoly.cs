@@ -198,7 +198,7 @@ namespace RalleRia
             if (File.Exists(path))
                 poly2.AppPath = path;
             else
-                return -2;
+                return (int)Polymsg.ERR_DEVICE_FILE_NOT_FOUND;
             try
             {
                 // The decrypted table must be loaded first, because its first line supplies the
@@ -222,9 +222,9 @@ namespace RalleRia
                                 // The model only has to contain the table's model name, while the
                                 // range and serial must start with the table's values.
                                 if (poly2.ModelName.IndexOf(iniModelName) < 0)
-                                    result = -6;
+                                    result = (int)Polymsg.ERR_DEVICE_ERROR_MODEL_NO;
                                 else if (!poly2.WaveRange.StartsWith(iniWaveRange))
-                                    result = -8;
+                                    result = (int)Polymsg.ERR_DEVICE_ERROR_WAVE_RANGE;
                                 else if (poly2.SerialNumber.StartsWith(iniSerialNumber))
                                 {
                                     // Returns with the port still open. Every other path closes
@@ -233,10 +233,10 @@ namespace RalleRia
                                     if (polyAxisSetting(poly2.SerialNumber) == 0)
                                         return 0;
                                     else
-                                        result = -7;
+                                        result = (int)Polymsg.ERR_DEVICE_ERROR_SERIAL_NO;
                                 }
                                 else
-                                    result = -7;
+                                    result = (int)Polymsg.ERR_DEVICE_ERROR_SERIAL_NO;
                             }
                         }
                     }
@@ -245,11 +245,11 @@ namespace RalleRia
             }
             catch
             {
-                return -3;
+                return (int)Polymsg.ERR_DEVICE_FILE_ERROR;
             }
             // A result of 0 here means no port produced a valid version reply, which is different
             // from the success return inside the loop.
-            if (result == 0) return -1;
+            if (result == 0) return (int)Polymsg.ERR_DEVICE_NOT_FOUND;
             return result;
         }
 
@@ -298,7 +298,7 @@ namespace RalleRia
                     deviceAxisCount = 2;
                     break;
                 default:
-                    return -7;
+                    return (int)Polymsg.ERR_DEVICE_ERROR_SERIAL_NO;
             }
             return 0;
         }
@@ -337,7 +337,7 @@ namespace RalleRia
                         // The reply is parsed on the receive thread into polyDeviceStatus. The
                         // extra 50 ms wait lets the STA frame land before the value is read.
                         if (WriteCommand(iAxis.ToString() + ",STA,?", COMMAND_TIME_OUT, 1) != 0)
-                            return -14;
+                            return (int)Polymsg.ERR_COMM_ERROR;
                         Delay_ms(50);
                         switch (polyDeviceStatus[i])
                         {
@@ -352,7 +352,7 @@ namespace RalleRia
                             case (int)Poly2_sta.status_error_angle_sensor:
                             case (int)Poly2_sta.status_error_TMC5130:
                             case (int)Poly2_sta.status_error_eeprom:
-                                return -10;
+                                return (int)Polymsg.ERR_FUNC_ERROR;
                             default:
                                 break;
                         }
@@ -366,7 +366,7 @@ namespace RalleRia
                     return (int)Polymsg.MSG_DEVICE_READY;
                 }
                 else
-                    return -12;
+                    return (int)Polymsg.ERR_COMM_CONN_LOST;
             }
             return (int)Polymsg.ERR_DEVICE_NOTCONNECTED;
         }
@@ -426,7 +426,7 @@ namespace RalleRia
             if (!sPort.IsOpen) return (int)Polymsg.ERR_DEVICE_NOTCONNECTED;
             // 장치가 사용중인지 확인
             if (poly2.busy) return (int)Polymsg.MSG_DEVICE_BUSY;
-            if (CW == "" || FWHM == "") return -10;
+            if (CW == "" || FWHM == "") return (int)Polymsg.ERR_FUNC_ERROR;
 
             poly2.msgRaman = false;
             try
@@ -436,7 +436,7 @@ namespace RalleRia
             }
             catch
             {
-                return -10;
+                return (int)Polymsg.ERR_FUNC_ERROR;
             }
 
             int result = SetWave(poly2.targetCWL, poly2.targetFWHM);
@@ -752,7 +752,7 @@ namespace RalleRia
             }
             catch
             {
-                return -3;
+                return (int)Polymsg.ERR_DEVICE_FILE_ERROR;
             }
             return (int)Polymsg.MSG_NO_ERROR;
         }
@@ -1219,10 +1219,10 @@ namespace RalleRia
             {
                 sPort.Close();
                 // Disposing leaves this SerialPort instance in place. PortOpen reuses the same
-                // object afterwards. The constant 10 is returned whether or not a port was open.
+                // object afterwards. The close code is returned whether or not a port was open.
                 sPort.Dispose();
             }
-            return 10;
+            return (int)Polymsg.MSG_DEVICE_CLOSE_PORT;
         }
 
         // 시리얼 포트를 연다.
@@ -1281,7 +1281,7 @@ namespace RalleRia
                 polyEnabled = true;
                 return 0;
             }
-            return -3;
+            return (int)Polymsg.ERR_DEVICE_FILE_ERROR;
         }
 
         // 시리얼 포트 수신 이벤트 핸들러
@@ -1371,7 +1371,7 @@ namespace RalleRia
                     return (int)Polymsg.ERR_COMM_TIMEOUT;
                 }
                 checkRcv = 0;
-                return -4;
+                return (int)Polymsg.ERR_DEVICE_NOT_READY;
             }
             catch
             {
@@ -1418,7 +1418,7 @@ namespace RalleRia
                     return (int)Polymsg.ERR_COMM_TIMEOUT;
                 }
                 checkRcv = 0;
-                return -4;
+                return (int)Polymsg.ERR_DEVICE_NOT_READY;
             }
             catch
             {
@@ -1438,7 +1438,7 @@ namespace RalleRia
                     // after the comma.
                     return (WriteCommand("1,?", 300, 1));
                 }
-                return -4;
+                return (int)Polymsg.ERR_DEVICE_NOT_READY;
             }
             catch
             {
@@ -1463,7 +1463,7 @@ namespace RalleRia
                                 return (int)Polymsg.MSG_NO_ERROR;
                 }
                 else
-                    return -4;
+                    return (int)Polymsg.ERR_DEVICE_NOT_READY;
             }
             catch
             {
