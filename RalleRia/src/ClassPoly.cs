@@ -6,7 +6,6 @@ using System.Windows.Forms;
 using System.Diagnostics;
 using System.IO;
 using System.Globalization;
-using static RalleRia.WATCrypt;
 
 namespace RalleRia
 {
@@ -205,8 +204,7 @@ namespace RalleRia
                 // model, serial and range prefixes that each port's device is compared against.
                 ReadDataFile(poly2.AppPath);
                 var portNames = SerialPort.GetPortNames();
-                int i, j = portNames.Length;
-                for (i = 0; i < j; i++)
+                for (int i = 0; i < portNames.Length; i++)
                 {
                     if (PortOpen(portNames[i]) == 0)
                     {
@@ -324,7 +322,7 @@ namespace RalleRia
         // 장치 각 축의 상태를 확인한다.
         public int GetDeviceStatus()
         {
-            if (sPort.IsOpen == true)
+            if (sPort.IsOpen)
             {
                 int okCnt = 0;
                 int dCnt = 0;
@@ -413,8 +411,6 @@ namespace RalleRia
                     result = (int)Polymsg.ERR_DEVICE_ERROR_WAVE_RANGE;
                 }
             }
-            else
-                return result;
             return result;
         }
 
@@ -547,7 +543,7 @@ namespace RalleRia
                 ScanEnd = end;
                 // An int FWHM is kept as a double so it can be compared exactly against table
                 // entries in FindWave.
-                ScanFwhm = Convert.ToDouble(fwhm, CultureInfo.InvariantCulture);
+                ScanFwhm = fwhm;
                 ScanStep = step;
                 // The delay is given in seconds and stored in milliseconds. For example, 0.5
                 // becomes 500.
@@ -815,8 +811,8 @@ namespace RalleRia
                 // c107 = 1e7 converts between nm and cm⁻¹. For example, 532 nm excitation gives
                 // 1e7/532 ≈ 18796.99 cm⁻¹. The Stokes line sits below that by the shift: 1000 cm⁻¹
                 // gives 1e7/17796.99 ≈ 561.9 nm.
-                double CenterFrequency_1 = Math.Round((double)c107 / iExcWavelength, 5);
-                double Center_Raman_shift = c107 / (CenterFrequency_1 - (double)iCenterRaman);
+                double CenterFrequency = Math.Round(c107 / iExcWavelength, 5);
+                double Center_Raman_shift = c107 / (CenterFrequency - iCenterRaman);
                 double CTRtemp = Math.Round(Center_Raman_shift, 1);
                 poly2.calibrated_Center_Raman_shift = 0;
 
@@ -845,20 +841,20 @@ namespace RalleRia
                 // iBandwidthRaman / 2 is integer division, so an odd bandwidth loses 0.5 cm⁻¹. The
                 // two edge wavelengths are rounded to 0.1 nm and their difference to a whole nm.
                 // For example, 561.8 nm with 100 cm⁻¹ gives about 563.4 − 560.2 ≈ 3 nm.
-                double CTRh_nm = Math.Round((double)(c107 / (((double)c107 / poly2.calibrated_Center_Raman_shift) + (iBandwidthRaman / 2))), 1);
-                double CTRl_nm = Math.Round((double)(c107 / (((double)c107 / poly2.calibrated_Center_Raman_shift) - (iBandwidthRaman / 2))), 1);
+                double CTRh_nm = Math.Round(c107 / ((c107 / poly2.calibrated_Center_Raman_shift) + (iBandwidthRaman / 2)), 1);
+                double CTRl_nm = Math.Round(c107 / ((c107 / poly2.calibrated_Center_Raman_shift) - (iBandwidthRaman / 2)), 1);
                 poly2.possible_bandwidth = Math.Round(CTRl_nm - CTRh_nm, 0);
 
                 double bandwidth_max_nm = poly2.calibrated_Center_Raman_shift - (poly2.possible_bandwidth / 2);
                 double bandwidth_min_nm = poly2.calibrated_Center_Raman_shift + (poly2.possible_bandwidth / 2);
-                poly2.CurrentRamanCenter = (int)(Math.Round(CenterFrequency_1 - (c107 / poly2.calibrated_Center_Raman_shift), 0));
-                poly2.CurrentRamanBandwidth = (int)(Math.Round(((double)c107 / bandwidth_max_nm - (double)c107 / bandwidth_min_nm), 0));
+                poly2.CurrentRamanCenter = (int)(Math.Round(CenterFrequency - (c107 / poly2.calibrated_Center_Raman_shift), 0));
+                poly2.CurrentRamanBandwidth = (int)(Math.Round((c107 / bandwidth_max_nm - c107 / bandwidth_min_nm), 0));
                 // The start point is nonzero only when the excitation lies below the device range,
                 // because only then does the range start on the Stokes side.
-                poly2.CurrentRamanStartPoint = (iExcWavelength < StartPoint_nm) ? (int)(Math.Round(CenterFrequency_1 - (c107 / StartPoint_nm), 0)) : 0;
-                poly2.CurrentRamanEndPoint = (int)(Math.Round(CenterFrequency_1 - (c107 / EndPoint_nm), 0));
-                poly2.CurrentRamanBandwidthLeft = (int)(Math.Round(CenterFrequency_1 - (double)c107 / bandwidth_max_nm, 0));
-                poly2.CurrentRamanBandwidthRight = (int)(Math.Round(CenterFrequency_1 - (double)c107 / bandwidth_min_nm, 0));
+                poly2.CurrentRamanStartPoint = (iExcWavelength < StartPoint_nm) ? (int)(Math.Round(CenterFrequency - (c107 / StartPoint_nm), 0)) : 0;
+                poly2.CurrentRamanEndPoint = (int)(Math.Round(CenterFrequency - (c107 / EndPoint_nm), 0));
+                poly2.CurrentRamanBandwidthLeft = (int)(Math.Round(CenterFrequency - c107 / bandwidth_max_nm, 0));
+                poly2.CurrentRamanBandwidthRight = (int)(Math.Round(CenterFrequency - c107 / bandwidth_min_nm, 0));
                 return 0;
             }
             catch
@@ -906,11 +902,11 @@ namespace RalleRia
                 poly2.calibrated_Center_Raman_shift = 0;
                 poly2.possible_bandwidth = 0;
 
-                double AntiRamanCenterFrequency = Math.Round((double)c107 / iExcWavelength, 5);
+                double AntiRamanCenterFrequency = Math.Round(c107 / iExcWavelength, 5);
                 // Anti-Stokes lines sit above the excitation frequency, so the shift is added. For
                 // example, 532 nm with 1000 cm⁻¹ gives 1e7/19796.99 ≈ 505.1 nm. The rounding and
                 // bandwidth steps match the Stokes conversion.
-                double Center_Raman_shift = c107 / (AntiRamanCenterFrequency + (double)iCenterRaman);
+                double Center_Raman_shift = c107 / (AntiRamanCenterFrequency + iCenterRaman);
                 double CTRtemp = Math.Round(Center_Raman_shift, 1);
                 poly2.calibrated_Center_Raman_shift = 0;
 
@@ -932,22 +928,22 @@ namespace RalleRia
                 }
                 // CWL, FWHM 설정
                 poly2.calibrated_Center_Raman_shift = Math.Round(poly2.calibrated_Center_Raman_shift, 1);
-                double CTRh_nm = Math.Round((double)(c107 / (((double)c107 / poly2.calibrated_Center_Raman_shift) + (iBandwidthRaman / 2))), 1);
-                double CTRl_nm = Math.Round((double)(c107 / (((double)c107 / poly2.calibrated_Center_Raman_shift) - (iBandwidthRaman / 2))), 1);
+                double CTRh_nm = Math.Round(c107 / ((c107 / poly2.calibrated_Center_Raman_shift) + (iBandwidthRaman / 2)), 1);
+                double CTRl_nm = Math.Round(c107 / ((c107 / poly2.calibrated_Center_Raman_shift) - (iBandwidthRaman / 2)), 1);
                 poly2.possible_bandwidth = Math.Round(CTRl_nm - CTRh_nm, 0);
 
                 double bandwidth_max_nm = poly2.calibrated_Center_Raman_shift - (poly2.possible_bandwidth / 2);
                 double bandwidth_min_nm = poly2.calibrated_Center_Raman_shift + (poly2.possible_bandwidth / 2);
-                poly2.CurrentRamanCenter = (int)(Math.Round((double)c107 / poly2.calibrated_Center_Raman_shift - AntiRamanCenterFrequency, 0));
-                poly2.CurrentRamanBandwidth = (int)(Math.Round(((double)c107 / bandwidth_max_nm - (double)c107 / bandwidth_min_nm), 0));
+                poly2.CurrentRamanCenter = (int)(Math.Round(c107 / poly2.calibrated_Center_Raman_shift - AntiRamanCenterFrequency, 0));
+                poly2.CurrentRamanBandwidth = (int)(Math.Round((c107 / bandwidth_max_nm - c107 / bandwidth_min_nm), 0));
 
                 // Mirrors the Stokes case: the start point is nonzero only when the excitation
                 // lies above the device range, and the end point comes from the short-wavelength
                 // edge.
-                poly2.CurrentRamanStartPoint = (iExcWavelength > EndPoint_nm) ? (int)(Math.Round((double)c107 / EndPoint_nm - AntiRamanCenterFrequency, 0)) : 0;
-                poly2.CurrentRamanEndPoint = (int)(Math.Round((double)c107 / StartPoint_nm - AntiRamanCenterFrequency, 0));
-                poly2.CurrentRamanBandwidthLeft = (int)(Math.Round((double)c107 / bandwidth_max_nm - AntiRamanCenterFrequency, 0));
-                poly2.CurrentRamanBandwidthRight = (int)(Math.Round((double)c107 / bandwidth_min_nm - AntiRamanCenterFrequency, 0));
+                poly2.CurrentRamanStartPoint = (iExcWavelength > EndPoint_nm) ? (int)(Math.Round(c107 / EndPoint_nm - AntiRamanCenterFrequency, 0)) : 0;
+                poly2.CurrentRamanEndPoint = (int)(Math.Round(c107 / StartPoint_nm - AntiRamanCenterFrequency, 0));
+                poly2.CurrentRamanBandwidthLeft = (int)(Math.Round(c107 / bandwidth_max_nm - AntiRamanCenterFrequency, 0));
+                poly2.CurrentRamanBandwidthRight = (int)(Math.Round(c107 / bandwidth_min_nm - AntiRamanCenterFrequency, 0));
                 return (int)Polymsg.MSG_NO_ERROR;
             }
             catch
@@ -1014,8 +1010,6 @@ namespace RalleRia
         // 스캔을 위한 파장값을 준비
         private int Findwave_TaskScan()
         {
-            int result = 0;
-
             // The count is rounded to 6 places before it truncates, so that float error such as
             // 0.3 / 0.1 = 2.999… does not drop the end point.
             if (ScanEnd > ScanStart)
@@ -1029,31 +1023,31 @@ namespace RalleRia
             // The list holds waveCnt + 1 points including both ends, and only exact 0.1 nm rounded
             // values. These must match the table keys exactly, for example 550.0, 550.5, 551.0.
             wavelist = new double[waveCnt + 1];
-            for (result = 0; result <= waveCnt; result++)
+            for (int i = 0; i <= waveCnt; i++)
             {
                 double cwl;
                 if (ScanEnd > ScanStart)
                 {
-                    cwl = Math.Round((ScanStart + result * ScanStep), 1);
+                    cwl = Math.Round((ScanStart + i * ScanStep), 1);
                 }
                 else
                 {
-                    cwl = Math.Round((ScanStart - result * ScanStep), 1);
+                    cwl = Math.Round((ScanStart - i * ScanStep), 1);
                 }
                 // The lookup is done only to validate the point here, with the offset that SetWave
                 // adds. Its target positions are overwritten by the next lookup and fetched again
                 // when the scan sets each point.
-                int _result = FindWave(Math.Round(cwl + poly2.movingWave, 1), ScanFwhm);
+                int result = FindWave(Math.Round(cwl + poly2.movingWave, 1), ScanFwhm);
                 poly2.commandWavelength = cwl;
                 poly2.commandFWHM = ScanFwhm;
-                if (_result == 0)
+                if (result == 0)
                 {
-                    wavelist[result] = cwl;
+                    wavelist[i] = cwl;
                 }
                 else
                 {
                     bScanWaveEnable = false;
-                    return (int)(_result);
+                    return result;
                 }
             }
             return (int)Polymsg.MSG_NO_ERROR;
@@ -1061,17 +1055,15 @@ namespace RalleRia
         internal void TaskScanWave()
         {
             ScanRunning = true;
-            double cwl=0;
             while (ScanRepeatCnt >= 1)
             {
                 for (int i = 0; i <= waveCnt; i++)
                 {
                     if (!bScanWaveEnable) break;
-                    cwl = wavelist[i];
                     // Runs on the scan thread. Serial port calls and the Application.DoEvents
                     // pumping inside Delay_ms both happen off the UI thread here, and the UI event
                     // is raised on this thread.
-                    if (SetWavelength(cwl, ScanFwhm)!=(int)Polymsg.MSG_NO_ERROR)
+                    if (SetWavelength(wavelist[i], ScanFwhm)!=(int)Polymsg.MSG_NO_ERROR)
                     {
                         bScanWaveEnable = false;
                         break;
@@ -1285,7 +1277,7 @@ namespace RalleRia
         }
 
         // 시리얼 포트 수신 이벤트 핸들러
-        private void sPort_DataReceived(object sender, System.IO.Ports.SerialDataReceivedEventArgs e)
+        private void sPort_DataReceived(object sender, SerialDataReceivedEventArgs e)
         {
             // Runs on the serial port's event thread, not the caller's. Bytes build up in
             // strRcvData across events until a carriage return (0x0D) ends a frame, so a reply
@@ -1507,9 +1499,9 @@ namespace RalleRia
         }
 
         // 폴리포트 명령 프로토콜 처리.
-        private void ProtocolPoly(string tmp)
+        private void ProtocolPoly(string frame)
         {
-            string[] token = tmp.Split(delimiterChars);
+            string[] token = frame.Split(delimiterChars);
             // Frames are split on space, comma and carriage return, and the prefix chooses the
             // handler. Axis numbers on the wire are 1-based and become indexes 0..5 here. A bad or
             // out-of-range token throws on the receive thread.
@@ -1611,14 +1603,14 @@ namespace RalleRia
                     // Besides building the text, several cases here set or clear poly2.busy, so
                     // calling this method changes whether later commands are accepted.
                     if (poly2.msgRaman)
-                        rStr = rStr = String.Format("Successfully changed wavelength. Wavelength:{0},Center:{1},Bandwidth:{2}",
+                        rStr = String.Format("Successfully changed wavelength. Wavelength:{0},Center:{1},Bandwidth:{2}",
                                                 poly2.commandWavelength.ToString("0.0"), poly2.commandCenterRaman.ToString("0"), poly2.commandBandwidth.ToString("0"));
 
                     else if (curDeviceType == deviceType.TML_wave)
-                        rStr = rStr = String.Format("Successfully changed wavelength and FWHM. CWL:{0}",
+                        rStr = String.Format("Successfully changed wavelength and FWHM. CWL:{0}",
                             poly2.commandWavelength.ToString("0.0"));
                     else
-                        rStr = rStr = String.Format("Successfully changed wavelength and FWHM. CWL:{0} , FWHM:{1}",
+                        rStr = String.Format("Successfully changed wavelength and FWHM. CWL:{0} , FWHM:{1}",
                             poly2.commandWavelength.ToString("0.0"), poly2.commandFWHM.ToString("0"));
                     poly2.busy = false;
                     break;

@@ -19,7 +19,8 @@ namespace RalleRia
         {
             if (Skey.Length != 8)
             {
-                throw (new Exception(("Invalid key. Key length must be 8 byte."))); };
+                throw new Exception("Invalid key. Key length must be 8 byte.");
+            }
             DESCryptoServiceProvider des = new DESCryptoServiceProvider();
             des.Key = Skey; des.IV = Skey;
             MemoryStream ms = new MemoryStream();
