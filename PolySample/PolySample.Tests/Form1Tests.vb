@@ -1,4 +1,4 @@
-''' <summary>Form1's jobs on a shown window, against the stand-in device from stubs/.</summary>
+''' <summary>Form1 on a shown window, against the stand-in device from stubs/.</summary>
 Public Class Form1Tests
     Implements IClassFixture(Of StandInDevice), IDisposable
 

@@ -7,12 +7,11 @@ Public Class Form1
     ''' </summary>
     Public poly As New RalleRia.ClassPoly
 
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles ButtonConnect.Click
+    Private Sub ButtonConnect_Click(sender As Object, e As EventArgs) Handles ButtonConnect.Click
 
         Dim ret As Integer
         Dim Model As String = ""
         Dim WaveRange As String = ""
-        Dim PortNo As String = ""
 
         ' Labels are filled and polling starts only when both the connect and the info read return
         ' MSG_NO_ERROR.
@@ -80,7 +79,7 @@ Public Class Form1
         ButtonGo.Enabled = False
     End Sub
 
-    Private Sub Button1_Click_1(sender As Object, e As EventArgs) Handles Button1.Click
+    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
         TextBox1.Text = poly.GetDllVer
     End Sub
 End Class
